@@ -36,7 +36,7 @@ Public Class KeyLokLic
 End Class
 <System.SerializableAttribute()> _
 Public Class DataFile
-    Dim m_rand As New Random
+    <System.NonSerializedAttribute()> Dim m_rand As New Random
     Public m_DataArray As ArrayList
     Private m_DeviceSerial As Integer
     Private m_CheckSum1 As Integer = 374512
