@@ -64,6 +64,7 @@ Partial Class Form1
         Me.f_lbDeviceSerial.Name = "f_lbDeviceSerial"
         Me.f_lbDeviceSerial.Size = New System.Drawing.Size(79, 19)
         Me.f_lbDeviceSerial.TabIndex = 8
+        Me.f_lbDeviceSerial.UseCompatibleTextRendering = True
         Me.f_lbDeviceSerial.Text = "Not Found!"
         '
         'f_lbFileSerial
@@ -74,6 +75,7 @@ Partial Class Form1
         Me.f_lbFileSerial.Name = "f_lbFileSerial"
         Me.f_lbFileSerial.Size = New System.Drawing.Size(79, 19)
         Me.f_lbFileSerial.TabIndex = 10
+        Me.f_lbFileSerial.UseCompatibleTextRendering = True
         Me.f_lbFileSerial.Text = "Not Found!"
         '
         'Label2
@@ -107,7 +109,7 @@ Partial Class Form1
         'Form1
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(8.0!, 16.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.ClientSize = New System.Drawing.Size(330, 104)
         Me.Controls.Add(Me.f_btProgram)
         Me.Controls.Add(Me.f_bnReadKeyLok)
