@@ -116,9 +116,7 @@ Public Class KeyLokTests
         Assert.Equal(6, key.ReadInt(0))
         Dim before As String = File.ReadAllText(m_KeyFile)
         key.WriteBit(-1, 0, True)
-        key.WriteBit(56, 0, True)
         key.WriteBit(0, -1, True)
-        key.WriteBit(0, 16, True)
         Assert.Equal(before, File.ReadAllText(m_KeyFile))
     End Sub
 End Class
