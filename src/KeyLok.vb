@@ -1,5 +1,3 @@
-Imports RemoteKeyLokIICREATE.KEYLOK
-
 ''' <summary>
 ''' Wraps the device DLL. Each operation is a sequence of KFUNC task calls. Every call overwrites
 ''' the two result fields, so they hold only the latest reply.
@@ -13,9 +11,6 @@ Friend Class KEYLOK
     Dim rnd As New Random
     ' Task codes for the API function
     Private Const TERMINATE As Integer = -1
-    ''' <summary>
-    ''' These task numbers are also passed as literals below, so the two must stay in step.
-    ''' </summary>
     Private Const KLCHECK As Integer = 1
     Private Const READAUTH As Integer = 2
     Private Const GETSN As Integer = 3
@@ -47,7 +42,7 @@ Friend Class KEYLOK
         ' RotateLeft changes the reply words in place, so the order of the steps below matters.
         ' intINTA uses both raw words, intINTC uses the rotated first word with the raw second
         ' word, and intINTB is the rotated second word.
-        KTASK(1, ValidateCode1, ValidateCode2, ValidateCode3)
+        KTASK(KLCHECK, ValidateCode1, ValidateCode2, ValidateCode3)
         ' Determine response to be sent back
         Dim intRot1 As Integer = _returnValue2 And 7
         Dim intRot2 As Integer = _returnValue1 And 15
@@ -78,8 +73,8 @@ Friend Class KEYLOK
         If CheckForKEYLOK() = True Then
             ' The read authorization must come first. The serial number is the full raw return of
             ' the task 3 call.
-            KTASK(2, READCODE1, READCODE2, READCODE3)
-            KTASK(3, rnd.Next(), rnd.Next(), rnd.Next())
+            KTASK(READAUTH, READCODE1, READCODE2, READCODE3)
+            KTASK(GETSN, rnd.Next(), rnd.Next(), rnd.Next())
             Dim serial As Integer = ReturnInt
             Me.TerminateHaspConnection()
             Return serial
@@ -121,8 +116,8 @@ Friend Class KEYLOK
         Dim blnHasp As Boolean
         blnHasp = CheckForKEYLOK()
         If blnHasp = True Then
-            KTASK(2, READCODE1, READCODE2, READCODE3)
-            KTASK(4, address, rnd.Next(), rnd.Next())
+            KTASK(READAUTH, READCODE1, READCODE2, READCODE3)
+            KTASK(GETVARWORD, address, rnd.Next(), rnd.Next())
             Dim ReadValue As Integer = ReturnInt
             Return ReadValue
         End If
@@ -138,11 +133,11 @@ Friend Class KEYLOK
         Dim blnHasp As Boolean
         blnHasp = CheckForKEYLOK()
         If blnHasp = True Then
-            KTASK(2, READCODE1, READCODE2, READCODE3)
+            KTASK(READAUTH, READCODE1, READCODE2, READCODE3)
             ' Writing needs the read authorization and then the write authorization, in this
             ' order, before task 6.
-            KTASK(5, WRITECODE1, WRITECODE2, WRITECODE3)
-            KTASK(6, address, Value, rnd.Next())
+            KTASK(WRITEAUTH, WRITECODE1, WRITECODE2, WRITECODE3)
+            KTASK(WRITEVARWORD, address, Value, rnd.Next())
         End If
         Me.TerminateHaspConnection()
     End Sub
@@ -180,11 +175,11 @@ Friend Class KEYLOK
         blnHasp = CheckForKEYLOK()
         If blnHasp = True Then
             Dim i As Integer
-            KTASK(2, READCODE1, READCODE2, READCODE3)
-            KTASK(5, WRITECODE1, WRITECODE2, WRITECODE3)
+            KTASK(READAUTH, READCODE1, READCODE2, READCODE3)
+            KTASK(WRITEAUTH, WRITECODE1, WRITECODE2, WRITECODE3)
             ' now clear all values
             For i = 0 To 58
-                KTASK(6, i, 0, rnd.Next)
+                KTASK(WRITEVARWORD, i, 0, rnd.Next)
             Next
         End If
         Me.TerminateHaspConnection()
@@ -194,7 +189,7 @@ Friend Class KEYLOK
     Friend Function CheckForKEYLOK() As Boolean
         ' This is the same handshake as IsCAIKey, so keep the two in step.
         Dim intINTA, intINTB, intINTC, intRot1, intRot2 As Integer
-        KTASK(1, ValidateCode1, ValidateCode2, ValidateCode3)
+        KTASK(KLCHECK, ValidateCode1, ValidateCode2, ValidateCode3)
         ' Determine response to be sent back
         intRot1 = _returnValue2 And 7
         intRot2 = _returnValue1 And 15
@@ -317,7 +312,7 @@ Friend Class KEYLOK
 
     Friend Sub TerminateHaspConnection()
         ' KTASK sends task -1 as 65535.
-        KTASK(-1, 0, 0, 0)
+        KTASK(TERMINATE, 0, 0, 0)
     End Sub
 
 End Class
