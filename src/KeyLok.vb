@@ -113,13 +113,10 @@ Friend Class KEYLOK
             ' Nothing for an Integer is 0.
             Return Nothing
         End If
-        Dim blnHasp As Boolean
-        blnHasp = CheckForKEYLOK()
-        If blnHasp = True Then
+        If CheckForKEYLOK() = True Then
             KTASK(READAUTH, READCODE1, READCODE2, READCODE3)
             KTASK(GETVARWORD, address, rnd.Next(), rnd.Next())
-            Dim ReadValue As Integer = ReturnInt
-            Return ReadValue
+            Return ReturnInt
         End If
         Return 0
        
@@ -130,9 +127,7 @@ Friend Class KEYLOK
         If (address > 55) Or (address < 0) Then
             Exit Sub
         End If
-        Dim blnHasp As Boolean
-        blnHasp = CheckForKEYLOK()
-        If blnHasp = True Then
+        If CheckForKEYLOK() = True Then
             KTASK(READAUTH, READCODE1, READCODE2, READCODE3)
             ' Writing needs the read authorization and then the write authorization, in this
             ' order, before task 6.
@@ -148,9 +143,7 @@ Friend Class KEYLOK
             _returnValue1 = 0
             Exit Sub
         End If
-        Dim blnHasp As Boolean
-        blnHasp = CheckForKEYLOK()
-        If blnHasp = True Then
+        If CheckForKEYLOK() = True Then
             Dim ToWrite As String = "0"
             Dim IntValue As Integer = Me.ReadInt(address)
             Dim ValueString As String = IntToBin(IntValue)
@@ -171,9 +164,7 @@ Friend Class KEYLOK
     End Sub
 
     Friend Sub ClearKeyLok()
-        Dim blnHasp As Boolean
-        blnHasp = CheckForKEYLOK()
-        If blnHasp = True Then
+        If CheckForKEYLOK() = True Then
             Dim i As Integer
             KTASK(READAUTH, READCODE1, READCODE2, READCODE3)
             KTASK(WRITEAUTH, WRITECODE1, WRITECODE2, WRITECODE3)
@@ -220,12 +211,11 @@ Friend Class KEYLOK
     ' Entering negative arguments converts the number to the
     ' negative value's true 2's complement value.
     Private Sub KTASK(ByVal arg1 As Integer, ByVal arg2 As Integer, ByVal arg3 As Integer, ByVal arg4 As Integer)
-        Dim int1, int2, int3, int4, intRet, int1a, a, b As Integer
+        Dim int1, int2, int3, int4, intRet, a As Integer
         'get 2's complement of numerical
-        int1a = arg1
+        int1 = arg1
         ' Negative arguments are mapped to their 16-bit two's complement, so -1 is sent as 65535.
-        If int1a < 0 Then int1a = (int1a + 65536)
-        int1 = int1a
+        If int1 < 0 Then int1 = (int1 + 65536)
         int2 = arg2
         If int2 < 0 Then int2 = (int2 + 65536)
         int3 = arg3
@@ -240,14 +230,12 @@ Friend Class KEYLOK
         If a > 32767 Then a = (a - 65536)
         If a < -32768 Then a = (a + 65536)
         _returnValue1 = a
-        b = CInt(Int(intRet / 65536))
-
-        _returnValue2 = b
+        _returnValue2 = CInt(Int(intRet / 65536))
     End Sub
 
     ' Use this function to follow the logic of this API DLL
     Private Sub RotateLeft(ByRef argument As Integer, ByVal count As Integer)
-        Dim bn, b, da, e As Integer
+        Dim b, da, e As Integer
         da = argument
         For e = 1 To count
             ' &HFFFF8000 is -32768. The mask equals it only when da is negative, that is when bit
@@ -271,9 +259,7 @@ Friend Class KEYLOK
             da = (da - 65536)
 
         End If
-        bn = da
-
-        argument = bn
+        argument = da
     End Sub
 
     Private Function IntToBin(ByVal IntegerNumber As Integer) As String
