@@ -70,13 +70,11 @@ Public Class DataFile
         m_DeviceSerial = SerialNum
     End Sub
     Public Sub AddLicense(ByVal Address As Integer, ByVal bit As Integer)
-        Dim newlic As KeyLokLic
         Dim Rand1 As Double = m_rand.NextDouble() * 100000
         Dim Rand2 As Double = m_rand.NextDouble() * 100000
-        newlic = New KeyLokLic(Address, bit, Rand1, Rand2)
-        m_DataArray.Add(newlic)
-        m_CheckSum1 = CInt(Math.Round(m_CheckSum1 + Address + bit))
-        m_CheckSum2 = CInt(Math.Round(m_CheckSum2 + bit + Math.Round(Rand1) - Address))
-        m_CheckSum3 = CInt(Math.Round(m_CheckSum3 + Math.Round(Rand1) + bit - Math.Round(Rand2)))
+        m_DataArray.Add(New KeyLokLic(Address, bit, Rand1, Rand2))
+        m_CheckSum1 = m_CheckSum1 + Address + bit
+        m_CheckSum2 = CInt(m_CheckSum2 + bit + Math.Round(Rand1) - Address)
+        m_CheckSum3 = CInt(m_CheckSum3 + Math.Round(Rand1) + bit - Math.Round(Rand2))
     End Sub
 End Class
