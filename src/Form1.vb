@@ -3,11 +3,11 @@ Imports System.Security.Cryptography
 Imports System.IO
 Public Class Form1
     Private m_DF As New DataFile(0)
-    Private m_rKye As Byte() = New [Byte](31) {}
+    Private m_rKey As Byte() = New [Byte](31) {}
     Private m_rIV As Byte() = New [Byte](15) {}
     Private m_KeyLok As New KEYLOK
 
-    Private Sub BindArraytoGrid()
+    Private Sub ShowFileSerial()
         f_lbFileSerial.Text = m_DF.DeviceSerial
     End Sub
 
@@ -37,13 +37,13 @@ Public Class Form1
         Try
             rij = Rijndael.Create()
             f = New FileStream(file, FileMode.Open)
-            cs = New CryptoStream(f, rij.CreateDecryptor(m_rKye, m_rIV), CryptoStreamMode.Read)
+            cs = New CryptoStream(f, rij.CreateDecryptor(m_rKey, m_rIV), CryptoStreamMode.Read)
 
             bf = New BinaryFormatter()
             m_DF = CType(bf.Deserialize(cs), DataFile)
             cs.Close()
             f.Close()
-            BindArraytoGrid()
+            ShowFileSerial()
 
         Catch e As Exception
             MsgBox("Unable to read File!", MsgBoxStyle.Critical)
