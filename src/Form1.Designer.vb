@@ -24,7 +24,7 @@ Partial Class Form1
     Friend WithEvents f_lblSerial As System.Windows.Forms.Label
     Friend WithEvents f_lbDeviceSerial As System.Windows.Forms.Label
     Friend WithEvents f_lbFileSerial As System.Windows.Forms.Label
-    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents f_lblFileSerial As System.Windows.Forms.Label
     Friend WithEvents f_bnReadKeyLok As System.Windows.Forms.Button
     Friend WithEvents f_btProgram As System.Windows.Forms.Button
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
@@ -32,7 +32,7 @@ Partial Class Form1
         Me.f_lblSerial = New System.Windows.Forms.Label()
         Me.f_lbDeviceSerial = New System.Windows.Forms.Label()
         Me.f_lbFileSerial = New System.Windows.Forms.Label()
-        Me.Label2 = New System.Windows.Forms.Label()
+        Me.f_lblFileSerial = New System.Windows.Forms.Label()
         Me.f_bnReadKeyLok = New System.Windows.Forms.Button()
         Me.f_btProgram = New System.Windows.Forms.Button()
         Me.SuspendLayout()
@@ -78,14 +78,14 @@ Partial Class Form1
         Me.f_lbFileSerial.UseCompatibleTextRendering = True
         Me.f_lbFileSerial.Text = "Not Found!"
         '
-        'Label2
+        'f_lblFileSerial
         '
-        Me.Label2.AutoSize = True
-        Me.Label2.Location = New System.Drawing.Point(20, 51)
-        Me.Label2.Name = "Label2"
-        Me.Label2.Size = New System.Drawing.Size(70, 17)
-        Me.Label2.TabIndex = 9
-        Me.Label2.Text = "File Serial"
+        Me.f_lblFileSerial.AutoSize = True
+        Me.f_lblFileSerial.Location = New System.Drawing.Point(20, 51)
+        Me.f_lblFileSerial.Name = "f_lblFileSerial"
+        Me.f_lblFileSerial.Size = New System.Drawing.Size(70, 17)
+        Me.f_lblFileSerial.TabIndex = 9
+        Me.f_lblFileSerial.Text = "File Serial"
         '
         'f_bnReadKeyLok
         '
@@ -114,7 +114,7 @@ Partial Class Form1
         Me.Controls.Add(Me.f_btProgram)
         Me.Controls.Add(Me.f_bnReadKeyLok)
         Me.Controls.Add(Me.f_lbFileSerial)
-        Me.Controls.Add(Me.Label2)
+        Me.Controls.Add(Me.f_lblFileSerial)
         Me.Controls.Add(Me.f_lbDeviceSerial)
         Me.Controls.Add(Me.f_lblSerial)
         Me.Controls.Add(Me.f_btLoad)
