@@ -3,8 +3,8 @@ Imports System.Security.Cryptography
 Imports System.IO
 Public Class Form1
     Private m_DF As New DataFile(0)
-    Private m_rKey As Byte() = New [Byte](31) {}
-    Private m_rIV As Byte() = New [Byte](15) {}
+    Private m_rKey As Byte() = New Byte(31) {}
+    Private m_rIV As Byte() = New Byte(15) {}
     Private m_KeyLok As New KEYLOK
 
     Private Sub ShowFileSerial()
